@@ -3,8 +3,6 @@ Imports System.IO
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-    Friend WithEvents DoNotOverwriteVbSources As System.Windows.Controls.CheckBox
-
     ''' <summary>
     ''' Reads the designer element tree that starts at line i and returns the index of the line
     ''' after the one where reading stopped.

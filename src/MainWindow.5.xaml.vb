@@ -9,15 +9,6 @@ Partial Public Class MainWindow
     ' The BackgroundWorker
     Private wrk As System.ComponentModel.BackgroundWorker
 
-    Friend WithEvents SourceLabel As System.Windows.Controls.Label
-    Friend WithEvents SourceTextBox As System.Windows.Controls.TextBox
-    Friend WithEvents SourceButton As System.Windows.Controls.Button
-    Friend WithEvents DestinationLabel As System.Windows.Controls.Label
-    Friend WithEvents DestinationTextBox As System.Windows.Controls.TextBox
-    Friend WithEvents DestinationButton As System.Windows.Controls.Button
-    Friend WithEvents MigrateButton As System.Windows.Controls.Button
-    Friend WithEvents StatusProgressBar As System.Windows.Controls.ProgressBar
-
     ''' <summary>
     ''' Converts one user control (.ctl) into a XAML file built from its designer block and a
     ''' code-behind class built from the rest. Both files are named after VB_Name.

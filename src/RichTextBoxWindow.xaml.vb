@@ -2,12 +2,8 @@ Imports System.ComponentModel
 Imports System.IO
 Imports System.Text
 
-<Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Public Class MainWindow
     Inherits System.Windows.Window
-
-    Friend WithEvents CopyrightLabel As System.Windows.Controls.Label
-    Friend WithEvents Label1 As System.Windows.Controls.Label
 
     <DebuggerNonUserCode()> _
     Public Sub New()
