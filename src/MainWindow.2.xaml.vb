@@ -68,7 +68,7 @@ Partial Public Class MainWindow
                             ContentStart = StartLocation + 4
                             ContentLength = StartAndEndLocations(StartLocation) - 4
                         End If
-                        Do While (ContentStart < ContentLength) AndAlso (FileContentAllBytes(ContentStart) = 0)
+                        Do While (ContentLength > 0) AndAlso (FileContentAllBytes(ContentStart) = 0)
                             ContentStart += 1
                             ContentLength -= 1
                         Loop
@@ -89,7 +89,7 @@ Partial Public Class MainWindow
                         If ContentString = "" Then
                             ' Add resource
                             ResourceInfoPack = New List(Of String) From {
-                                TabSequence(TabCount + 1) & "<x:Static x:Key=""" & ResFileName & "ResourceAt" & StartLocations(StartLocation) & """ Member=""System: String.Empty"" />"
+                                TabSequence(TabCount + 1) & "<x:Static x:Key=""" & ResFileName & "ResourceAt" & StartLocations(StartLocation) & """ Member=""System:String.Empty"" />"
                                 }
                             DesignerLinesList.Insert(Location, ResourceInfoPack)
                             Location += 1
