@@ -1409,7 +1409,7 @@ Partial Public Class MainWindow
 
             ElseIf Words.Item(0).Word = "WEIGHT" AndAlso PropertyName = "FONT" Then
 
-                If Convert.ToInt32(Words.Item(2).Word, Globalization.CultureInfo.InvariantCulture) > 0 Then
+                If Convert.ToInt32(Words.Item(2).Word, Globalization.CultureInfo.InvariantCulture) > 400 Then
 
                     AddLiteralToLinePack(CurrentLinePack, " FontWeight=""Bold""")
 
