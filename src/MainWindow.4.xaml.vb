@@ -291,7 +291,7 @@ Partial Public Class MainWindow
             Do
                 DontIgnore = False
                 ' Only single-part lines are checked for ATTRIBUTE. The loop stops at the first
-                ' line that is not one, and y has already moved past that line.
+                ' line that is not one, and y stays on that line.
                 If LinesList(y).Count = 1 Then
                     FileName = LinesList(y)(0)
                     If FileName.ToUpper.Trim.StartsWith("ATTRIBUTE ") Then
@@ -307,7 +307,7 @@ Partial Public Class MainWindow
                         DontIgnore = True
                     End If
                 End If
-                y += 1
+                If DontIgnore Then y += 1
             Loop While DontIgnore AndAlso y < LinesList.Count
             For Each FileName In CommentsList
                 l = New List(Of String)

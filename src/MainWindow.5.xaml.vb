@@ -45,8 +45,8 @@ Partial Public Class MainWindow
                 End If
                 Dim Done As Boolean
                 ' Reads the run of Attribute lines that follows the header. The loop ends on the
-                ' first line that is not a single-string Attribute line, and by then i has already
-                ' moved past that line; CleanupAndAddLines starts from there.
+                ' first line that is not a single-string Attribute line, and i stays on that line;
+                ' CleanupAndAddLines starts from there.
                 Do
                     Done = False
                     ListLine = FileContent(i)
@@ -70,7 +70,7 @@ Partial Public Class MainWindow
                             Done = True
                         End If
                     End If
-                    i += 1
+                    If Done Then i += 1
                 Loop While Done AndAlso i < FileContent.Count
                 ' Attribute comments go above the Public Class line, in source order.
                 For Each Stat As String In VbContent
@@ -157,7 +157,7 @@ Partial Public Class MainWindow
                             Done = True
                         End If
                     End If
-                    i += 1
+                    If Done Then i += 1
                 Loop While Done AndAlso i < FileContent.Count
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
@@ -225,7 +225,7 @@ Partial Public Class MainWindow
                             Done = True
                         End If
                     End If
-                    i += 1
+                    If Done Then i += 1
                 Loop While Done AndAlso i < FileContent.Count
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
@@ -327,7 +327,7 @@ Partial Public Class MainWindow
                             Done = True
                         End If
                     End If
-                    i += 1
+                    If Done Then i += 1
                 Loop While Done AndAlso i < FileContent.Count
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
