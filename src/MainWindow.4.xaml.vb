@@ -174,7 +174,7 @@ Partial Public Class MainWindow
                 If y > 0 Then
                     FoundElement = lin(w.Line).Substring(w.Start, y)
                 ElseIf y < 0 AndAlso (w.Index = WordsInLine.Count - 1 OrElse WordsInLine(w.Index + 1).Word.StartsWith("(")) Then
-                    FoundElement = lin(w.Line).Substring(w.Start + w.Word.Length).Trim
+                    FoundElement = lin(w.Line).Substring(w.Start, w.Word.Length)
                 End If
                 If FoundElement <> "" Then
                     For Each p In ElementNames
