@@ -540,6 +540,8 @@ Partial Public Class MainWindow
             Else
                 ' Start the migration now
                 If doorgaan Then
+                    ' Disabled at once, so no second click starts a run while this one collects files.
+                    MigrateButton.IsEnabled = False
                     ' A fresh worker per run keeps the handlers from being attached twice.
                     wrk = New System.ComponentModel.BackgroundWorker
                     wrk.WorkerReportsProgress = True
