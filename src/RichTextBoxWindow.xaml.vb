@@ -51,6 +51,7 @@ Partial Public Class MainWindow
 
         For Each Line As String In LinePack
             CurrentCharCount = 0
+            If WordExploringStage = 1 Then WordExploringStage = 2  'A line break ends the current word
             For Each c As Char In Line
                 Dim ChangeChar As Boolean = False   'Processing character
                 ' The same character is re-examined until a stage consumes it. A stage change
