@@ -162,9 +162,10 @@ Partial Public Class MainWindow
             Line = LinePack(WordToErase.Line)
             Line = Line.Substring(0, WordToErase.Start)
             LinePack(WordToErase.Line) = Line
-            If WordToErase.NextWordStart < LinePack.Count Then
-                Line = LinePack(WordToErase.NextWordStart)
-                Line = Line.Substring(WordToErase.NextWordStartLine)
+            If WordToErase.NextWordStartLine < LinePack.Count Then
+                Line = LinePack(WordToErase.NextWordStartLine)
+                Line = Line.Substring(WordToErase.NextWordStart)
+                LinePack(WordToErase.NextWordStartLine) = Line
             End If
             LineCount -= 1
             Do While LineCount > 0
