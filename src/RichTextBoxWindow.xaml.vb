@@ -393,12 +393,14 @@ Partial Public Class MainWindow
         If iNoParent = "*" Then iNoParent = ""
         i = ""
         ' Underscores are appended until the name with its suffix is not among the final names.
-        ' When BaseName already has a final name, nothing is appended here.
+        ' When BaseName already has a final name, its underscores are used again.
         If Not ElementFinalNames.ContainsKey(BaseName) Then
             Do While ElementFinalNames.ContainsValue(BaseName & i & iNoParent)
                 i &= "_"
             Loop
             ElementFinalNames.Add(BaseName, BaseName & i)
+        Else
+            i = ElementFinalNames(BaseName).Substring(BaseName.Length)
         End If
         If ElementInfo.ContainsKey("UseXName") Then
             AddLiteralToLinePack(LinePack, " x:Name=")
