@@ -108,9 +108,6 @@ Partial Public Class MainWindow
         End With
     End Sub
 
-    '' Only add Strings to WpfForm Region!
-    '' Translate FileContent to WpfForm!
-    '' CleanupAndAddLines(FileContent, LineNumber, WpfForm, XmlResources, XmlEventhandlers)
     Private Sub CreateUserDocument(ByVal SourceFile As String, ByVal SourcePath As String, ByVal DestinationPath As String, ByVal DoNotOverwriteVbSources As Boolean)
         ' Converts one user document (.dob) the same way as a user control, with ".dox" as the
         ' designer file and "UserDocument" passed to CleanupAndAddLines.
@@ -188,9 +185,6 @@ Partial Public Class MainWindow
         End With
     End Sub
 
-    '' Only add Strings to WpfForm Region!
-    '' Translate FileContent to WpfForm!
-    '' CleanupAndAddLines(FileContent, LineNumber, WpfForm, XmlResources, XmlEventhandlers)
     Private Sub CreateModule(ByVal SourceFile As String, ByVal SourcePath As String, ByVal DestinationPath As String, ByVal DoNotOverwriteVbSources As Boolean)
         ' Converts a module (.bas) into a single .vb file holding a Public Module. There is no
         ' designer block, so attribute scanning starts at the first line and no XAML is written.
@@ -255,9 +249,6 @@ Partial Public Class MainWindow
         End With
     End Sub
 
-    '' Only add Strings to WpfForm Region!
-    '' Translate FileContent to WpfForm!
-    '' CleanupAndAddLines(FileContent, LineNumber, WpfForm, XmlResources, XmlEventhandlers)
     Private Sub CreateClass(ByVal SourceFile As String, ByVal SourcePath As String, ByVal DestinationPath As String, ByVal DoNotOverwriteVbSources As Boolean)
         ' Converts a class (.cls) into a single .vb file holding a Public Class; no XAML is
         ' written.

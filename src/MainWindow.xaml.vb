@@ -3,9 +3,6 @@ Imports System.Globalization
 Partial Public Class MainWindow
     Inherits System.Windows.Window
 
-#Region "Version 2.0"
-
-#Region "New Method: AddBackgroundInfoToLinePack"
     ''' <summary>
     ''' Lines are inserted into DesignerLinesList at Location. The advanced position is returned
     ''' because Location is passed by value.
@@ -94,9 +91,7 @@ Partial Public Class MainWindow
 
         Return Location
     End Function
-#End Region
 
-#Region "New Method: AddButtonSizeInfoToLinePack"
     Private Sub AddButtonSizeInfoToLinePack(ByVal LinePack As List(Of String), ByVal ElementInfo As Dictionary(Of String, String))
         If ElementInfo.ContainsKey("ButtonWidth") Then
             AddLiteralToLinePack(LinePack, " Width=""")
@@ -110,9 +105,7 @@ Partial Public Class MainWindow
             AddLiteralToLinePack(LinePack, """")
         End If
     End Sub
-#End Region
 
-#Region "New Method: AddToolbarImageInfoToLinePack"
     Private Function AddToolbarImageInfoToLinePack(ByVal ElementInfo As Dictionary(Of String, String), ByVal DesignerLinesList As List(Of List(Of String)), ByVal Location As Integer, ByVal TabCount As Integer) As Integer
         If ElementInfo.ContainsKey("ToolbarImage") Then
             Dim ContentIndex As Integer
@@ -131,9 +124,7 @@ Partial Public Class MainWindow
         End If
         Return Location
     End Function
-#End Region
 
-#Region "New Method: AddActiveXNamespacesToLinePack"
     Private Function AddActiveXNamespacesToLinePack(ByVal LinePack As List(Of String), ByVal ActiveXControlList As List(Of String), ByVal Location As Integer, ByVal TabCount As Integer) As Integer
         Dim DotIndex As Integer
         Dim ControlNamespace As String
@@ -177,9 +168,7 @@ Partial Public Class MainWindow
         End If
         Return Location
     End Function
-#End Region
 
-#Region "New Method: AddResourceNamespacesToLinePack"
     Private Sub AddResourceNamespacesToLinePack(ByVal LinePack As List(Of String), ByVal ResourceList As Dictionary(Of String, ResourceData), ByVal Location As Integer, ByVal TabCount As Integer)
         ' This is needed only when resources exist; ReadTextFromLine registers them with type
         ' String. One line is inserted at Location and no new position is returned.
@@ -188,9 +177,7 @@ Partial Public Class MainWindow
             LinePack.Insert(Location, TabSequence(TabCount) & "xmlns:System=""clr-namespace:System;assembly=mscorlib""")
         End If
     End Sub
-#End Region
 
-#Region "New Method: AddContentStartInfoToLinePack"
     Private Function AddContentStartInfoToLinePack(ByVal ElementInfo As Dictionary(Of String, String), ByVal TabCount As Integer, ByVal DesignerLinesList As List(Of List(Of String)), ByVal Location As Integer) As Integer
         ' A wrapper is needed only for more than one content item. AddContentEndInfoToLinePack
         ' tests the same condition, so the opening and closing tags stay paired. A non-numeric
@@ -214,9 +201,7 @@ Partial Public Class MainWindow
         End If
         Return Location
     End Function
-#End Region
 
-#Region "New Method: AddContentInfoToLinePack"
     Private Function AddContentInfoToLinePack(ByVal LinePack As List(Of String), ByVal ElementInfo As Dictionary(Of String, String), ByVal TabCount As Integer, ByVal DesignerLinesList As List(Of List(Of String)), ByVal Location As Integer, ByVal CurrentElementType As String) As Integer
         If ElementInfo.ContainsKey("Content") Then
             If ElementInfo("Content").Trim().StartsWith("{") Then
@@ -251,9 +236,7 @@ Partial Public Class MainWindow
         End If
         Return Location
     End Function
-#End Region
 
-#Region "New Method: AddContentEndInfoToLinePack"
     Private Function AddContentEndInfoToLinePack(ByVal ElementInfo As Dictionary(Of String, String), ByVal TabCount As Integer, ByVal DesignerLinesList As List(Of List(Of String)), ByVal Location As Integer) As Integer
         If ElementInfo.ContainsKey("ContentCount") AndAlso Convert.ToInt32(ElementInfo("ContentCount"), CultureInfo.InvariantCulture) > 1 Then
             Dim Lines As List(Of String)
@@ -268,11 +251,7 @@ Partial Public Class MainWindow
         End If
         Return Location
     End Function
-#End Region
 
-#End Region
-
-#Region "New Method: ReadTextFromLine"
     Private Function ReadTextFromLine(ByVal Line As String, ByVal WordsList As List(Of WordData), ByVal Location As Integer,
                                       ByVal ToEndOfLine As Boolean, ByVal ResourceList As Dictionary(Of String, ResourceData),
                                       ByVal ElementInfo As Dictionary(Of String, String), ByVal ElementInfoKey As String, ByVal CheckEndingTag As Boolean) As String
@@ -333,9 +312,7 @@ Partial Public Class MainWindow
         End If
         Return Text
     End Function
-#End Region
 
-#Region "New Method: AddTopLevelInfoToLinePack"
     Private Sub AddTopLevelInfoToLinePack(ByVal LinePack As List(Of String), ByVal ElementInfo As Dictionary(Of String, String), ByVal CurrentElementType As String)
         Dim BS As Integer
 
@@ -389,9 +366,7 @@ Partial Public Class MainWindow
             End Select
         End If
     End Sub
-#End Region
 
-#Region "New Method: AddCommentsToDesignerLinesList"
     Private Sub AddCommentsToDesignerLinesList(ByVal CommentsLinePack As List(Of String), ByVal DesignerLinesList As List(Of List(Of String)), ByVal Location As Integer, ByVal TabCount As Integer)
         If CommentsLinePack.Count > 0 Then
             ' The caller's list is modified in place by adding the comment markers, so a
@@ -413,9 +388,7 @@ Partial Public Class MainWindow
             Next
         End If
     End Sub
-#End Region
 
-#Region "New Method: AddElementEnding"
     Private Sub AddElementEnding(ByVal elm As String, ByVal DesignerLinesList As List(Of List(Of String)), ByVal TabCount As Integer, ByVal ElementInfo As Dictionary(Of String, String))
         Dim Lines As List(Of String)
         ' With EndElementBelow set to "1", the closing tag gets its own line at the end of the
@@ -430,6 +403,5 @@ Partial Public Class MainWindow
             AddLiteralToLinePack(Lines, "</" & elm & ">")
         End If
     End Sub
-#End Region
 
 End Class
