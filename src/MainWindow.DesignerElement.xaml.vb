@@ -16,7 +16,7 @@ Partial Public Class MainWindow
         Dim TempStr As String
         ' Set by END when PropertyName is empty, by ENDPROPERTY when it is not, or after the
         ' single element of a top-level call, where CurrentElementType is empty.
-        Dim End_Renamed As Boolean = False
+        Dim BlockEnded As Boolean = False
         Dim Line As List(Of String)
         Dim DeclarationLinePack As List(Of String)
         Dim Words As List(Of WordData)
@@ -24,8 +24,8 @@ Partial Public Class MainWindow
         Dim NewElementInfo As Dictionary(Of String, String)
         Dim ResultLinePack As List(Of String)
         Dim Result As String
-        Dim ResultForeColor As String
-        Dim Parent As List(Of String)
+        Dim ActiveXPropertyName As String
+        Dim ElementActiveXControlList As List(Of String)
         Dim index As Integer
         Dim ActiveXVarName As String
         Dim ActiveXName As String
@@ -37,7 +37,7 @@ Partial Public Class MainWindow
         Dim ElementResourceList As Dictionary(Of String, ResourceData)
         Dim EndCount As Integer
         Dim MenuLine As Integer
-        Dim MenuContainsSeparators As Boolean
+        Dim IsContextMenu As Boolean
         Dim ElementStartLinePack As List(Of String)
         Dim NewResourceData As ResourceData
         Dim ResourceFileName As String
@@ -45,7 +45,7 @@ Partial Public Class MainWindow
 
         ' The loop also stops at the end of LinesList, so an unterminated block returns
         ' LinesList.Count.
-        Do While Not End_Renamed AndAlso i < LinesList.Count
+        Do While Not BlockEnded AndAlso i < LinesList.Count
 
             'First, read the next line of input code.
             Line = LinesList.Item(i)
@@ -87,7 +87,7 @@ Partial Public Class MainWindow
                 ContentElementAdded = False
 
                 'Initialize value
-                Parent = Nothing
+                ElementActiveXControlList = Nothing
 
                 ' EndCount has two roles. For forms and user controls it is the slot in
                 ' ElementStartLinePack where namespace declarations are inserted. For hosted
@@ -105,7 +105,7 @@ Partial Public Class MainWindow
                 ' MenuItem's first pack.
                 ContentLine = -1
 
-                MenuContainsSeparators = False
+                IsContextMenu = False
 
                 If Words.Item(1).Word = "VB.FORM" Then
                     ElementStartLinePack.Add(TabSequence(TabCount) + "<Window x:Class=""" + ElementName + """")
@@ -131,7 +131,7 @@ Partial Public Class MainWindow
                     ' A fresh list of ActiveX libraries for this top-level element. Every nested
                     ' element receives it as ActiveXControlList, so all hosted controls in one
                     ' form share one prefix numbering.
-                    Parent = New List(Of String)
+                    ElementActiveXControlList = New List(Of String)
 
                     'Create the variable used to hold resources.
                     ElementResourceList = New Dictionary(Of String, ResourceData)
@@ -166,7 +166,7 @@ Partial Public Class MainWindow
 
                     TabIndent = TabIndent + 1
 
-                    Parent = New List(Of String)
+                    ElementActiveXControlList = New List(Of String)
 
                     'Create the variable used to hold resources.
                     ElementResourceList = New Dictionary(Of String, ResourceData)
@@ -357,10 +357,10 @@ Partial Public Class MainWindow
 
                 End If
 
-                'Initialize the Parent variable if it is empty.
-                If Parent Is Nothing Then
+                'Initialize ElementActiveXControlList if it is empty.
+                If ElementActiveXControlList Is Nothing Then
                     'If this element is not a top-level element, then the variable likely was not initialized when the parent form was read.
-                    Parent = ActiveXControlList
+                    ElementActiveXControlList = ActiveXControlList
                 End If
 
                 If ElementIsActiveXControl Then
@@ -376,7 +376,7 @@ Partial Public Class MainWindow
                 index = DesignerLinesList.Count
                 ' PropertyName is empty, so only a bare END stops the nested call. Nested
                 ' BEGINPROPERTY blocks return through ENDPROPERTY.
-                i = ReadDesignerElement(i + 1, DesignerLinesList, LinesList, ResultLinePack, NewElementInfo, ChildCommentsLinePack, Words.Item(1).Word, TabCount + TabIndent, "", ElementNames, ElementFinalNames, ElementIsActiveXControl, Parent, ElementResourceList, AdditionalResources, ResourceFile, SourcePath, DestinationPath, TopLevelElement, Menu)
+                i = ReadDesignerElement(i + 1, DesignerLinesList, LinesList, ResultLinePack, NewElementInfo, ChildCommentsLinePack, Words.Item(1).Word, TabCount + TabIndent, "", ElementNames, ElementFinalNames, ElementIsActiveXControl, ElementActiveXControlList, ElementResourceList, AdditionalResources, ResourceFile, SourcePath, DestinationPath, TopLevelElement, Menu)
 
                 'Add code for the start of the content, like the opening of quoted text or from a referring variable.
                 'Once the content is gathered, this code should be inserted into the LinesList elements.
@@ -411,7 +411,7 @@ Partial Public Class MainWindow
                     End If
 
                     'Add additional content namespaces to the top of the form.
-                    EndCount = AddActiveXNamespacesToLinePack(ElementStartLinePack, Parent, EndCount, TabCount + 1)
+                    EndCount = AddActiveXNamespacesToLinePack(ElementStartLinePack, ElementActiveXControlList, EndCount, TabCount + 1)
 
                     AddResourceNamespacesToLinePack(ElementStartLinePack, ElementResourceList, EndCount, TabCount + 1)
 
@@ -429,7 +429,7 @@ Partial Public Class MainWindow
                 ElseIf Words.Item(1).Word = "VB.USERCONTROL" OrElse Words.Item(1).Word = "VB.USERDOCUMENT" Then
 
                     'Add additional content namespaces to the top of the form.
-                    EndCount = AddActiveXNamespacesToLinePack(ElementStartLinePack, Parent, EndCount, TabCount + 1)
+                    EndCount = AddActiveXNamespacesToLinePack(ElementStartLinePack, ElementActiveXControlList, EndCount, TabCount + 1)
 
                     AddResourceNamespacesToLinePack(ElementStartLinePack, ElementResourceList, EndCount, TabCount + 1)
 
@@ -472,7 +472,7 @@ Partial Public Class MainWindow
 
                     ' The returned flag is kept until the closing stage. There it chooses between
                     ' a ContextMenu moved to AdditionalResources and a plain MenuItem.
-                    MenuContainsSeparators = SwitchIfContextMenu(ResultLinePack, NewElementInfo, Words.Item(1).Word, CurrentElementType, ChildCommentsLinePack)
+                    IsContextMenu = SwitchIfContextMenu(ResultLinePack, NewElementInfo, Words.Item(1).Word, CurrentElementType, ChildCommentsLinePack)
 
                     index = AddBackgroundInfoToLinePack(ResultLinePack, NewElementInfo, DesignerLinesList, index, TabCount + 1, Words.Item(1).Word, TopLevelElement)
 
@@ -588,7 +588,7 @@ Partial Public Class MainWindow
 
                 ElseIf Words.Item(1).Word = "VB.MENU" AndAlso Not IsActiveXControl Then
 
-                    If MenuContainsSeparators Then
+                    If IsContextMenu Then
 
                         AddElementEnding("ContextMenu", DesignerLinesList, TabCount, NewElementInfo)
 
@@ -682,7 +682,7 @@ Partial Public Class MainWindow
 
                 ' A top-level call reads one element and stops after it.
                 If CurrentElementType = "" Then
-                    End_Renamed = True
+                    BlockEnded = True
                 End If
 
             ElseIf Words.Item(0).Word = "BEGINPROPERTY" Then
@@ -905,7 +905,7 @@ Partial Public Class MainWindow
                 End If
 
                 If CurrentElementType = "" Then
-                    End_Renamed = True
+                    BlockEnded = True
                 End If
 
             ElseIf Words.Item(0).Word = "END" AndAlso PropertyName = "" Then
@@ -913,36 +913,35 @@ Partial Public Class MainWindow
                 'The element definition ends with the word "END" by itself.  It also ends
                 'with the word "ENDPROPERTY" on its own line, but that usually indicates the end
                 'of a property definition and not the element definition.
-                End_Renamed = True
+                BlockEnded = True
 
             ElseIf Words.Item(0).Word = "ENDPROPERTY" AndAlso PropertyName <> "" Then
                 'This indicates the end of a property definition.  PropertyName holds
                 'a non-empty string only when reading properties.
-                End_Renamed = True
+                BlockEnded = True
 
             ElseIf IsActiveXControl Then
 
                 ' An ActiveX property line comes either as "Name=value" in one word or as "Name =
-                ' value"; index is the word holding the value. ResultForeColor receives the
-                ' property name.
+                ' value"; index is the word holding the value.
                 If Words.Item(0).Word.EndsWith("=") Then
-                    ResultForeColor = TempStr.Substring(Words.Item(0).Start, Words.Item(0).Word.Length - 1).Trim
+                    ActiveXPropertyName = TempStr.Substring(Words.Item(0).Start, Words.Item(0).Word.Length - 1).Trim
                     index = 1
                 Else
-                    ResultForeColor = TempStr.Substring(Words.Item(0).Start, Words.Item(0).Word.Length).Trim
+                    ActiveXPropertyName = TempStr.Substring(Words.Item(0).Start, Words.Item(0).Word.Length).Trim
                     index = 2
                 End If
 
                 Result = ReadTextFromLine(TempStr, Words, index, False, ResourceList, Nothing, "", False).Trim
 
-                ActiveXCleanup.CleanupProperties(CurrentElementType, PropertyName, ResultForeColor, Result, ResourceList, ElementInfo)
+                ActiveXCleanup.CleanupProperties(CurrentElementType, PropertyName, ActiveXPropertyName, Result, ResourceList, ElementInfo)
 
                 ' When Result is Nothing after cleanup, the raw line is kept as a comment instead
                 ' of an attribute.
                 If Result IsNot Nothing Then
 
                     AddLiteralToLinePack(CurrentLinePack, " ")
-                    AddLiteralToLinePack(CurrentLinePack, ResultForeColor)
+                    AddLiteralToLinePack(CurrentLinePack, ActiveXPropertyName)
                     AddLiteralToLinePack(CurrentLinePack, "=")
                     AddTextToLinePack(CurrentLinePack, Result)
 
@@ -1464,7 +1463,7 @@ Partial Public Class MainWindow
             End If
 
             ' Not advancing on the ending line leaves i on it for the return value.
-            If Not End_Renamed Then
+            If Not BlockEnded Then
                 i = i + 1
             End If
         Loop
