@@ -16,10 +16,10 @@ Partial Public Class MainWindow
 
     ''' <summary>
     ''' Rewrites the code lines from index i to the end into FinalLinesList, updating old syntax and
-    ''' attaching Handles clauses to event procedures. It has no declared return type, and it
-    ''' returns the last text copied (see the loop at 206).
+    ''' attaching Handles clauses to event procedures. It returns the last text copied (see the
+    ''' loop at its end).
     ''' </summary>
-    Private Function CleanupAndAddLines(LinesList As List(Of List(Of String)), i As Integer, FinalLinesList As List(Of List(Of String)), ElementNames As Dictionary(Of String, String), ElementFinalNames As Dictionary(Of String, String), SourceType As String)
+    Private Function CleanupAndAddLines(LinesList As List(Of List(Of String)), i As Integer, FinalLinesList As List(Of List(Of String)), ElementNames As Dictionary(Of String, String), ElementFinalNames As Dictionary(Of String, String), SourceType As String) As String
         Dim FoundElement, ControlName As String
         Dim y As Integer
         Dim p As KeyValuePair(Of String, String)
@@ -248,24 +248,24 @@ Partial Public Class MainWindow
     ''' generated code-behind honours it.
     ''' </summary>
     Private Sub CreateForm(SourceFile As String, SourcePath As String, DestinationPath As String, DoNotOverwriteVbSources As Boolean)
-        Dim XmlFile, VbFile, FileName, FinalForm As String
+        Dim ResourceFile, VbFile, Line, FinalForm As String
         Dim DontIgnore As Boolean
         Dim y As Integer
-        Dim UserControlNames, ControlFinalNames As Dictionary(Of String, String)
+        Dim ElementNames, ElementFinalNames As Dictionary(Of String, String)
         Dim l As List(Of String)
         Dim LinesList As List(Of List(Of String))
         Dim DesignerLinesList As List(Of List(Of String))
-        Dim CommentLines As List(Of List(Of String))
+        Dim CodeLinesList As List(Of List(Of String))
         Dim CommentsList As List(Of String)
 
         ' Read Form wireframe file
         LinesList = LoadSourceFile(SourceFile)
 
-        CommentLines = New List(Of List(Of String))
+        CodeLinesList = New List(Of List(Of String))
         CommentsList = New List(Of String)
         DesignerLinesList = New List(Of List(Of String))
-        UserControlNames = New Dictionary(Of String, String)
-        ControlFinalNames = New Dictionary(Of String, String)
+        ElementNames = New Dictionary(Of String, String)
+        ElementFinalNames = New Dictionary(Of String, String)
         FinalForm = ""
 
         ' The first lines are Forms header:
@@ -281,9 +281,9 @@ Partial Public Class MainWindow
             ' Main.frx.
             If LinesList(y).Count = 1 AndAlso LinesList(y)(0).ToUpper.Trim.StartsWith("VERSION") Then
                 ' Read Form header.
-                XmlFile = SourceFile.Substring(0, SourceFile.Length - 4) & ".frx"
+                ResourceFile = SourceFile.Substring(0, SourceFile.Length - 4) & ".frx"
                 ' After this call, y points to the first line after the designer section.
-                y = BuildDesignerLinesList(y + 1, DesignerLinesList, LinesList, UserControlNames, ControlFinalNames, XmlFile, SourcePath, DestinationPath, "Window")
+                y = BuildDesignerLinesList(y + 1, DesignerLinesList, LinesList, ElementNames, ElementFinalNames, ResourceFile, SourcePath, DestinationPath, "Window")
             End If
 
             ' Read the first Attributes.
@@ -293,26 +293,26 @@ Partial Public Class MainWindow
                 ' Only single-part lines are checked for ATTRIBUTE. The loop stops at the first
                 ' line that is not one, and y stays on that line.
                 If LinesList(y).Count = 1 Then
-                    FileName = LinesList(y)(0)
-                    If FileName.ToUpper.Trim.StartsWith("ATTRIBUTE ") Then
-                        If FileName.Trim.ToUpper.Contains("VB_NAME") Then
+                    Line = LinesList(y)(0)
+                    If Line.ToUpper.Trim.StartsWith("ATTRIBUTE ") Then
+                        If Line.Trim.ToUpper.Contains("VB_NAME") Then
                             ' Attribute VB_Name = "frmMain" gives frmMain, which becomes the class
                             ' and file name.
-                            FinalForm = FileName.Substring(FileName.ToUpper.IndexOf("=") + 1).Trim.Replace("""", "")
+                            FinalForm = Line.Substring(Line.ToUpper.IndexOf("=") + 1).Trim.Replace("""", "")
                         Else
                             ' The offset 10 is the length of "ATTRIBUTE ", so only the rest of the
                             ' line is kept as a comment.
-                            CommentsList.Add("' " & FileName.Substring(FileName.ToUpper.IndexOf("ATTRIBUTE ") + 10))
+                            CommentsList.Add("' " & Line.Substring(Line.ToUpper.IndexOf("ATTRIBUTE ") + 10))
                         End If
                         DontIgnore = True
                     End If
                 End If
                 If DontIgnore Then y += 1
             Loop While DontIgnore AndAlso y < LinesList.Count
-            For Each FileName In CommentsList
+            For Each Line In CommentsList
                 l = New List(Of String)
-                l.Add(FileName)
-                CommentLines.Add(l)
+                l.Add(Line)
+                CodeLinesList.Add(l)
             Next
         End If
 
@@ -325,26 +325,26 @@ Partial Public Class MainWindow
 
         l = New List(Of String)
         l.Add("Public Class " & VbFile)
-        CommentLines.Add(l)
+        CodeLinesList.Add(l)
         l = New List(Of String)
         l.Add("")
-        CommentLines.Add(l)
+        CodeLinesList.Add(l)
 
-        FileName = CleanupAndAddLines(LinesList, y, CommentLines, UserControlNames, ControlFinalNames, "Form")
-        If FileName.Trim <> "" Then
+        Line = CleanupAndAddLines(LinesList, y, CodeLinesList, ElementNames, ElementFinalNames, "Form")
+        If Line.Trim <> "" Then
             l = New List(Of String)
             l.Add("")
-            CommentLines.Add(l)
+            CodeLinesList.Add(l)
         End If
 
         l = New List(Of String)
         l.Add("End Class")
-        CommentLines.Add(l)
+        CodeLinesList.Add(l)
 
         ' The markup file is always overwritten. The code-behind is skipped when overwriting is
         ' disabled.
         SaveDestinationFile(DesignerLinesList, VbFile & ".xaml", SourceFile, SourcePath, DestinationPath, False)
-        SaveDestinationFile(CommentLines, VbFile & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
+        SaveDestinationFile(CodeLinesList, VbFile & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
     End Sub
 
 End Class

@@ -15,11 +15,11 @@ Partial Public Class MainWindow
     ''' </summary>
     Private Sub CreateUserControl(ByVal SourceFile As String, ByVal SourcePath As String, ByVal DestinationPath As String, ByVal DoNotOverwriteVbSources As Boolean)
         Dim FileContent As List(Of List(Of String)) = LoadSourceFile(SourceFile)
-        Dim WpfForm As New List(Of List(Of String))
+        Dim CodeLinesList As New List(Of List(Of String))
         Dim VbContent As New List(Of String)
-        Dim XmlAttached As New List(Of List(Of String))
-        Dim XmlResources As New Dictionary(Of String, String)
-        Dim XmlEventHandlers As New Dictionary(Of String, String)
+        Dim DesignerLinesList As New List(Of List(Of String))
+        Dim ElementNames As New Dictionary(Of String, String)
+        Dim ElementFinalNames As New Dictionary(Of String, String)
         Dim FriendlyName As String = ""
         With FileContent
             Dim ListLine As List(Of String)
@@ -40,7 +40,7 @@ Partial Public Class MainWindow
                         ' give a wrong path.
                         Dim DesignerFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".ctx"
                         ' The returned index is where the attribute loop below resumes.
-                        i = BuildDesignerLinesList(i + 1, XmlAttached, FileContent, XmlResources, XmlEventHandlers, DesignerFile, SourcePath, DestinationPath, "UserControl")
+                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, DesignerFile, SourcePath, DestinationPath, "UserControl")
                     End If
                 End If
                 Dim Done As Boolean
@@ -76,7 +76,7 @@ Partial Public Class MainWindow
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
                     ListLine.Add(Stat)
-                    WpfForm.Add(ListLine)
+                    CodeLinesList.Add(ListLine)
                 Next
             End If
             ' Without a VB_Name attribute, or for an empty file, the source file name is used, so
@@ -86,25 +86,25 @@ Partial Public Class MainWindow
             End If
             ListLine = New List(Of String)
             ListLine.Add("Public Class " & FriendlyName)
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ListLine = New List(Of String)
             ListLine.Add("")
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ' Only whether the result is blank matters here: a non-blank result gets a blank line
             ' before End Class.
-            Dim inter As String = CleanupAndAddLines(FileContent, i, WpfForm, XmlResources, XmlEventHandlers, "UserControl")
-            If inter.Trim <> "" Then
+            Dim LastLine As String = CleanupAndAddLines(FileContent, i, CodeLinesList, ElementNames, ElementFinalNames, "UserControl")
+            If LastLine.Trim <> "" Then
                 ListLine = New List(Of String)
                 ListLine.Add("")
-                WpfForm.Add(ListLine)
+                CodeLinesList.Add(ListLine)
             End If
             ListLine = New List(Of String)
             ListLine.Add("End Class")
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ' The XAML file is always written with False, so the overwrite checkbox only governs
             ' the .xaml.vb file.
-            SaveDestinationFile(XmlAttached, FriendlyName & ".xaml", SourceFile, SourcePath, DestinationPath, False)
-            SaveDestinationFile(WpfForm, FriendlyName & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
+            SaveDestinationFile(DesignerLinesList, FriendlyName & ".xaml", SourceFile, SourcePath, DestinationPath, False)
+            SaveDestinationFile(CodeLinesList, FriendlyName & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
         End With
     End Sub
 
@@ -112,11 +112,11 @@ Partial Public Class MainWindow
         ' Converts one user document (.dob) the same way as a user control, with ".dox" as the
         ' designer file and "UserDocument" passed to CleanupAndAddLines.
         Dim FileContent As List(Of List(Of String)) = LoadSourceFile(SourceFile)
-        Dim WpfForm As New List(Of List(Of String))
+        Dim CodeLinesList As New List(Of List(Of String))
         Dim VbContent As New List(Of String)
-        Dim XmlAttached As New List(Of List(Of String))
-        Dim XmlResources As New Dictionary(Of String, String)
-        Dim XmlEventHandlers As New Dictionary(Of String, String)
+        Dim DesignerLinesList As New List(Of List(Of String))
+        Dim ElementNames As New Dictionary(Of String, String)
+        Dim ElementFinalNames As New Dictionary(Of String, String)
         Dim FriendlyName As String = ""
         With FileContent
             Dim ListLine As List(Of String)
@@ -134,7 +134,7 @@ Partial Public Class MainWindow
                         ' Same four-character cut as for user controls: "C:\p\Doc.dob" becomes
                         ' "C:\p\Doc.dox".
                         Dim DesignerFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".dox"
-                        i = BuildDesignerLinesList(i + 1, XmlAttached, FileContent, XmlResources, XmlEventHandlers, DesignerFile, SourcePath, DestinationPath, "UserControl")
+                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, DesignerFile, SourcePath, DestinationPath, "UserControl")
                     End If
                 End If
                 Dim Done As Boolean
@@ -159,7 +159,7 @@ Partial Public Class MainWindow
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
                     ListLine.Add(Stat)
-                    WpfForm.Add(ListLine)
+                    CodeLinesList.Add(ListLine)
                 Next
             End If
             If FriendlyName = "" Then
@@ -167,21 +167,21 @@ Partial Public Class MainWindow
             End If
             ListLine = New List(Of String)
             ListLine.Add("Public Class " & FriendlyName)
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ListLine = New List(Of String)
             ListLine.Add("")
-            WpfForm.Add(ListLine)
-            Dim inter As String = CleanupAndAddLines(FileContent, i, WpfForm, XmlResources, XmlEventHandlers, "UserDocument")
-            If inter.Trim <> "" Then
+            CodeLinesList.Add(ListLine)
+            Dim LastLine As String = CleanupAndAddLines(FileContent, i, CodeLinesList, ElementNames, ElementFinalNames, "UserDocument")
+            If LastLine.Trim <> "" Then
                 ListLine = New List(Of String)
                 ListLine.Add("")
-                WpfForm.Add(ListLine)
+                CodeLinesList.Add(ListLine)
             End If
             ListLine = New List(Of String)
             ListLine.Add("End Class")
-            WpfForm.Add(ListLine)
-            SaveDestinationFile(XmlAttached, FriendlyName & ".xaml", SourceFile, SourcePath, DestinationPath, False)
-            SaveDestinationFile(WpfForm, FriendlyName & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
+            CodeLinesList.Add(ListLine)
+            SaveDestinationFile(DesignerLinesList, FriendlyName & ".xaml", SourceFile, SourcePath, DestinationPath, False)
+            SaveDestinationFile(CodeLinesList, FriendlyName & ".xaml.vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
         End With
     End Sub
 
@@ -190,10 +190,10 @@ Partial Public Class MainWindow
         ' designer block, so attribute scanning starts at the first line and no XAML is written.
         ' The empty dictionaries only fill the parameters of CleanupAndAddLines.
         Dim FileContent As List(Of List(Of String)) = LoadSourceFile(SourceFile)
-        Dim WpfForm As New List(Of List(Of String))
+        Dim CodeLinesList As New List(Of List(Of String))
         Dim VbContent As New List(Of String)
-        Dim XmlResources As New Dictionary(Of String, String)
-        Dim XmlEventHandlers As New Dictionary(Of String, String)
+        Dim ElementNames As New Dictionary(Of String, String)
+        Dim ElementFinalNames As New Dictionary(Of String, String)
         Dim FriendlyName As String = ""
         With FileContent
             Dim ListLine As List(Of String)
@@ -224,7 +224,7 @@ Partial Public Class MainWindow
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
                     ListLine.Add(Stat)
-                    WpfForm.Add(ListLine)
+                    CodeLinesList.Add(ListLine)
                 Next
             End If
             If FriendlyName = "" Then
@@ -232,20 +232,20 @@ Partial Public Class MainWindow
             End If
             ListLine = New List(Of String)
             ListLine.Add("Public Module " & FriendlyName)
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ListLine = New List(Of String)
             ListLine.Add("")
-            WpfForm.Add(ListLine)
-            Dim inter As String = CleanupAndAddLines(FileContent, i, WpfForm, XmlResources, XmlEventHandlers, "Module")
-            If inter.Trim <> "" Then
+            CodeLinesList.Add(ListLine)
+            Dim LastLine As String = CleanupAndAddLines(FileContent, i, CodeLinesList, ElementNames, ElementFinalNames, "Module")
+            If LastLine.Trim <> "" Then
                 ListLine = New List(Of String)
                 ListLine.Add("")
-                WpfForm.Add(ListLine)
+                CodeLinesList.Add(ListLine)
             End If
             ListLine = New List(Of String)
             ListLine.Add("End Module")
-            WpfForm.Add(ListLine)
-            SaveDestinationFile(WpfForm, FriendlyName & ".vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
+            CodeLinesList.Add(ListLine)
+            SaveDestinationFile(CodeLinesList, FriendlyName & ".vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
         End With
     End Sub
 
@@ -253,10 +253,10 @@ Partial Public Class MainWindow
         ' Converts a class (.cls) into a single .vb file holding a Public Class; no XAML is
         ' written.
         Dim FileContent As List(Of List(Of String)) = LoadSourceFile(SourceFile)
-        Dim WpfForm As New List(Of List(Of String))
+        Dim CodeLinesList As New List(Of List(Of String))
         Dim VbContent As New List(Of String)
-        Dim XmlResources As New Dictionary(Of String, String)
-        Dim XmlEventHandlers As New Dictionary(Of String, String)
+        Dim ElementNames As New Dictionary(Of String, String)
+        Dim ElementFinalNames As New Dictionary(Of String, String)
         Dim FriendlyName As String = ""
         With FileContent
             Dim ListLine As List(Of String)
@@ -323,7 +323,7 @@ Partial Public Class MainWindow
                 For Each Stat As String In VbContent
                     ListLine = New List(Of String)
                     ListLine.Add(Stat)
-                    WpfForm.Add(ListLine)
+                    CodeLinesList.Add(ListLine)
                 Next
             End If
             If FriendlyName = "" Then
@@ -331,20 +331,20 @@ Partial Public Class MainWindow
             End If
             ListLine = New List(Of String)
             ListLine.Add("Public Class " & FriendlyName)
-            WpfForm.Add(ListLine)
+            CodeLinesList.Add(ListLine)
             ListLine = New List(Of String)
             ListLine.Add("")
-            WpfForm.Add(ListLine)
-            Dim inter As String = CleanupAndAddLines(FileContent, i, WpfForm, XmlResources, XmlEventHandlers, "Class")
-            If inter.Trim <> "" Then
+            CodeLinesList.Add(ListLine)
+            Dim LastLine As String = CleanupAndAddLines(FileContent, i, CodeLinesList, ElementNames, ElementFinalNames, "Class")
+            If LastLine.Trim <> "" Then
                 ListLine = New List(Of String)
                 ListLine.Add("")
-                WpfForm.Add(ListLine)
+                CodeLinesList.Add(ListLine)
             End If
             ListLine = New List(Of String)
             ListLine.Add("End Class")
-            WpfForm.Add(ListLine)
-            SaveDestinationFile(WpfForm, FriendlyName & ".vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
+            CodeLinesList.Add(ListLine)
+            SaveDestinationFile(CodeLinesList, FriendlyName & ".vb", SourceFile, SourcePath, DestinationPath, DoNotOverwriteVbSources)
         End With
     End Sub
 
