@@ -7,12 +7,10 @@ Module Common
     ''' Zero or negative counts give an empty string.
     ''' </summary>
     Public Function TabSequence(ByVal NumberOfTabs As Integer) As String
-        Dim c As Integer
         Dim s As New StringBuilder
-        c = NumberOfTabs
-        While c > 0
+        While NumberOfTabs > 0
             s.Append(vbTab)
-            c -= 1
+            NumberOfTabs -= 1
         End While
         Return s.ToString
     End Function

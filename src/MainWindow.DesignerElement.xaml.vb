@@ -136,7 +136,7 @@ Partial Public Class MainWindow
                     'Create the variable used to hold resources.
                     ElementResourceList = New Dictionary(Of String, ResourceData)
 
-                    'Create the AdditionalLines variable.
+                    'Create the AdditionalResources list.
                     AdditionalResources = New List(Of List(Of String))
 
                     ' A value of -1 in both fields means no top-level menu item has been seen yet.
@@ -171,7 +171,7 @@ Partial Public Class MainWindow
                     'Create the variable used to hold resources.
                     ElementResourceList = New Dictionary(Of String, ResourceData)
 
-                    'Create the AdditionalLines variable.
+                    'Create the AdditionalResources list.
                     AdditionalResources = New List(Of List(Of String))
 
                     NewElementInfo.Add("EndElementBelow", "1")
@@ -1195,7 +1195,7 @@ Partial Public Class MainWindow
             ElseIf Words.Item(0).Word = "MULTILINE" Then
                 'Determines whether a TextBox can display multiple lines of text.
 
-                If Not Convert.ToString(Words.Item(2).Word, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If Not Words.Item(2).Word = 0 Then
 
                     AddLiteralToLinePack(CurrentLinePack, " TextWrapping=""Wrap""")
 
@@ -1252,7 +1252,7 @@ Partial Public Class MainWindow
 
             ElseIf Words.Item(0).Word = "SHOWINTASKBAR" Then
 
-                If Convert.ToString(Words.Item(2).Word, Globalization.CultureInfo.InvariantCulture) = 0 Then
+                If Words.Item(2).Word = 0 Then
                     'The default is true
                     AddLiteralToLinePack(CurrentLinePack, " ShowInTaskbar=""False""")
                 End If

@@ -99,9 +99,9 @@ Partial Public Class MainWindow
                                 TabSequence(TabCount + 1) & "<System:String x:Key=""" & ResFileName & "ResourceAt" & StartLocations(StartLocation) & """>"
                                 }
                             If ContainsUnusualCharacters AndAlso ContentString.Contains("(Format)") AndAlso ContentString.Contains("(Text)") Then
-                                AddLiteralToLinePack(ResourceInfoPack, FormatStringText(ContentStringBuilder.ToString))
+                                AddLiteralToLinePack(ResourceInfoPack, FormatStringText(ContentString))
                             Else
-                                AddLiteralToLinePack(ResourceInfoPack, ValidXMLText(ContentStringBuilder.ToString, False))
+                                AddLiteralToLinePack(ResourceInfoPack, ValidXMLText(ContentString, False))
                             End If
                             AddLiteralToLinePack(ResourceInfoPack, "</System:String>")
                             DesignerLinesList.Insert(Location, ResourceInfoPack)
@@ -111,7 +111,7 @@ Partial Public Class MainWindow
                             If ContainsUnusualCharacters AndAlso ContentString.Contains("(Format)") AndAlso ContentString.Contains("(Text)") Then
                                 ' Include the original text in the Designer file just in case the conversion built in to VB6 to WPF didn't work properly.
                                 ResourceInfoPack = New List(Of String)
-                                AddLiteralToLinePack(ResourceInfoPack, TabSequence(TabCount + 1) & "<!-- Original: " & ValidXMLText(ContentStringBuilder.ToString, False) & " -->")
+                                AddLiteralToLinePack(ResourceInfoPack, TabSequence(TabCount + 1) & "<!-- Original: " & ValidXMLText(ContentString, False) & " -->")
                                 DesignerLinesList.Insert(Location, ResourceInfoPack)
                                 Location += 1
                             End If
