@@ -177,12 +177,10 @@ Partial Public Class MainWindow
     End Function
 
     Public Function ReplaceWords(ByVal StartingWord As WordData, ByVal WordsList As List(Of WordData), ByVal LinePack As List(Of String), ByVal ParamArray NewWords() As String) As List(Of WordData)
-        Dim startindex As Integer = NewWords.Length - 1
-        For k As Integer = 0 To startindex
+        For k As Integer = 0 To NewWords.Length - 1
             ' Every erase rebuilds the word list, so the same index now holds the word that
             ' followed the erased one. NewWords.Length words are removed from StartingWord on.
-            Dim nextword As WordData = WordsList(StartingWord.Index)
-            WordsList = EraseWord(nextword, LinePack)
+            WordsList = EraseWord(WordsList(StartingWord.Index), LinePack)
         Next
         Dim l As String = LinePack(StartingWord.Line)
         ' Rebuilds the line around the erased range. A separating space is added before the new
@@ -267,7 +265,7 @@ Partial Public Class MainWindow
         ' With an empty pack, the literal starts the first line; otherwise it is appended to the
         ' last line.
         If LinePack.Count = 0 Then
-            LinePack.Add(NewLiteral.ToString)
+            LinePack.Add(NewLiteral)
         Else
             LinePack(LinePack.Count - 1) &= NewLiteral
         End If
@@ -379,28 +377,28 @@ Partial Public Class MainWindow
     End Function
 
     Private Sub AddNameInfoToLinePack(ByVal LinePack As List(Of String), ByVal ElementNames As Dictionary(Of String, String), ByVal ElementFinalNames As Dictionary(Of String, String), ByVal ElementInfo As Dictionary(Of String, String))
-        Dim i As String
+        Dim Underscores As String
         Dim BaseName As String = ElementInfo("Name")
         ' The text after the last comma of the ElementNames entry becomes a suffix on the name,
         ' and "*" stands for no suffix.
-        Dim NamePosition As Integer = ElementNames(BaseName).LastIndexOf(",")
-        Dim iNoParent As String
-        If NamePosition >= 0 Then
-            iNoParent = ElementNames(BaseName).Substring(NamePosition + 1)
+        Dim CommaPosition As Integer = ElementNames(BaseName).LastIndexOf(",")
+        Dim IndexSuffix As String
+        If CommaPosition >= 0 Then
+            IndexSuffix = ElementNames(BaseName).Substring(CommaPosition + 1)
         Else
-            iNoParent = ElementNames(BaseName)
+            IndexSuffix = ElementNames(BaseName)
         End If
-        If iNoParent = "*" Then iNoParent = ""
-        i = ""
+        If IndexSuffix = "*" Then IndexSuffix = ""
+        Underscores = ""
         ' Underscores are appended until the name with its suffix is not among the final names.
         ' When BaseName already has a final name, its underscores are used again.
         If Not ElementFinalNames.ContainsKey(BaseName) Then
-            Do While ElementFinalNames.ContainsValue(BaseName & i & iNoParent)
-                i &= "_"
+            Do While ElementFinalNames.ContainsValue(BaseName & Underscores & IndexSuffix)
+                Underscores &= "_"
             Loop
-            ElementFinalNames.Add(BaseName, BaseName & i)
+            ElementFinalNames.Add(BaseName, BaseName & Underscores)
         Else
-            i = ElementFinalNames(BaseName).Substring(BaseName.Length)
+            Underscores = ElementFinalNames(BaseName).Substring(BaseName.Length)
         End If
         If ElementInfo.ContainsKey("UseXName") Then
             AddLiteralToLinePack(LinePack, " x:Name=")
@@ -408,9 +406,9 @@ Partial Public Class MainWindow
             AddLiteralToLinePack(LinePack, " Name=")
         End If
         If ElementInfo.ContainsKey("IsWindowsFormsHost") Then
-            AddTextToLinePack(LinePack, BaseName & "WindowsFormsHost" & i & iNoParent)
+            AddTextToLinePack(LinePack, BaseName & "WindowsFormsHost" & Underscores & IndexSuffix)
         Else
-            AddTextToLinePack(LinePack, BaseName & i & iNoParent)
+            AddTextToLinePack(LinePack, BaseName & Underscores & IndexSuffix)
         End If
     End Sub
 
