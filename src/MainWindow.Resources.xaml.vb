@@ -31,11 +31,11 @@ Partial Public Class MainWindow
                 ' Each entry runs up to the next start offset, and the last one runs to the end of
                 ' the file. For example, starts 0, 26 and 80 in a 100-byte file give lengths 26,
                 ' 54 and 20.
-                For Counter1 As Integer = 0 To StartLocations.Count - 1
-                    If Counter1 = (StartLocations.Count - 1) Then
-                        StartAndEndLocations.Add(StartLocations.Keys(Counter1), FileContentAllBytes.Length - StartLocations.Keys(Counter1))
+                For StartIndex As Integer = 0 To StartLocations.Count - 1
+                    If StartIndex = (StartLocations.Count - 1) Then
+                        StartAndEndLocations.Add(StartLocations.Keys(StartIndex), FileContentAllBytes.Length - StartLocations.Keys(StartIndex))
                     Else
-                        StartAndEndLocations.Add(StartLocations.Keys(Counter1), StartLocations.Keys(Counter1 + 1) - StartLocations.Keys(Counter1))
+                        StartAndEndLocations.Add(StartLocations.Keys(StartIndex), StartLocations.Keys(StartIndex + 1) - StartLocations.Keys(StartIndex))
                     End If
                 Next
                 Dim ResFileName As String = Path.GetFileNameWithoutExtension(ResourceFile)
