@@ -35,12 +35,12 @@ Partial Public Class MainWindow
                     LineUpperTrimmed = LineUpper.Trim
                     If LineUpperTrimmed.StartsWith("VERSION") Then
                         ' Cuts off the last four characters, the ".ctl" extension that Migrate
-                        ' guarantees, to find the companion designer file, so "C:\p\Foo.ctl"
+                        ' guarantees, to find the companion resource file, so "C:\p\Foo.ctl"
                         ' becomes "C:\p\Foo.ctx". A name without a four-character extension would
                         ' give a wrong path.
-                        Dim DesignerFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".ctx"
+                        Dim ResourceFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".ctx"
                         ' The returned index is where the attribute loop below resumes.
-                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, DesignerFile, SourcePath, DestinationPath, "UserControl")
+                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, ResourceFile, SourcePath, DestinationPath, "UserControl")
                     End If
                 End If
                 Dim Done As Boolean
@@ -133,8 +133,8 @@ Partial Public Class MainWindow
                     If LineUpperTrimmed.StartsWith("VERSION") Then
                         ' Same four-character cut as for user controls: "C:\p\Doc.dob" becomes
                         ' "C:\p\Doc.dox".
-                        Dim DesignerFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".dox"
-                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, DesignerFile, SourcePath, DestinationPath, "UserControl")
+                        Dim ResourceFile As String = SourceFile.Substring(0, SourceFile.Length - 4) & ".dox"
+                        i = BuildDesignerLinesList(i + 1, DesignerLinesList, FileContent, ElementNames, ElementFinalNames, ResourceFile, SourcePath, DestinationPath, "UserControl")
                     End If
                 End If
                 Dim Done As Boolean
